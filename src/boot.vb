@@ -39,6 +39,7 @@ Public Class Singlecon
                 End Select
             Catch ex As Exception
                 WriteDebug("create main exception:" & ex.Message)
+                Throw
             End Try
         End With
     End Sub
