@@ -99,7 +99,7 @@ Public Module Launcher
     End Sub
    
 
-    Private Sub showex(ByVal ex As Exception, ByVal b As String)
+    Private Sub showex(ByVal ex As Exception, ByVal title As String)
         Using ef As New vpwidget.ErrMsg
             Dim tb As New RichTextBox
             With tb
@@ -111,7 +111,7 @@ Public Module Launcher
             Dim ll As New LinkLabel
             ll.Visible = False
             Dim lb As New Label
-            lb.Text = b
+            lb.Text = title
             ef.upd(lb, ll, tb, "")
             ef.ShowDialog()
         End Using
